@@ -248,11 +248,11 @@ Module Th1DCom
         MsgBox(xx, , "ファイル保存完了")
     End Sub
     ''' <summary>
-    ''' Cuts at the first dot anywhere in the string, so "run.v2.dat" gives "run".
+    ''' Cuts at the last dot, so only the extension goes: "run.v2.dat" gives "run.v2".
     ''' </summary>
     Public Sub FileName(ByVal fxx As String, ByRef fxb As String)
         Dim ix As Integer
-        ix = InStr(fxx, ".")
+        ix = InStrRev(fxx, ".")
         If ix > 0 Then
             fxb = Left(fxx, ix - 1)
         Else
@@ -396,13 +396,13 @@ Module Th1DCom
     End Sub
     ''' <summary>
     ''' UFileA(0) holds the new entry and slots 1–6 hold the list, most recent first. A match in
-    ''' slots 2–6 is overwritten by shifting the slots above it down. Otherwise every slot moves
+    ''' slots 1–6 is overwritten by shifting the slots above it down. Otherwise every slot moves
     ''' down by one and slot 6 drops off.
     ''' </summary>
     Public Sub UFileAddA()
         Dim i1, i2 As Integer
         i2 = 0
-        For i1 = 2 To 6
+        For i1 = 1 To 6
             If UFileA(i1) = UFileA(0) Then
                 For i2 = i1 - 1 To 0 Step -1
                     UFileA(i2 + 1) = UFileA(i2)

@@ -242,8 +242,9 @@ Public Class Th1DPos5
             ca1 = ca.Split(","c)
             Th1DCom.Ncycle = CType(ca1(1), Integer)
             Th1DCom.Idcycle = CType(ca1(3), Integer)
-            ' With Ncycle=10 and Idcycle=5, cyc=3. Cycles 0, 5 and 10 then give 33, 67 and 100.
-            cyc = CType(Th1DCom.Ncycle / Th1DCom.Idcycle + 1, Single)
+            ' cyc is the count of written cycles. With Ncycle=10 and Idcycle=3, cycles 0, 3, 6, 9 and 10
+            ' are written, so cyc=5 and the last one gives 100.
+            cyc = CType((Th1DCom.Ncycle + Th1DCom.Idcycle - 1) \ Th1DCom.Idcycle + 1, Single)
 
             '読み込みステップの最小値、最大値
             '定常解(非定常計算のｻｲｸﾙNo.0に対応）を要求するかどうかのチェック
