@@ -142,7 +142,6 @@ Partial Class Th1DMenu
         '
         'ListBox1
         '
-        Me.ListBox1.ItemHeight = 12
         Me.ListBox1.Location = New System.Drawing.Point(16, 134)
         Me.ListBox1.Name = "ListBox1"
         Me.ListBox1.Size = New System.Drawing.Size(448, 88)
