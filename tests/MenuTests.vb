@@ -45,12 +45,14 @@ Public Class MenuTests
         Open(m, f)
         Dim held = Snapshot()
         Dim other = Path.Combine(Dir, "other.csv")
-        File.WriteAllText(other, "番号,名前" & vbLf & "1,a" & vbLf)
-
-        Assert.Equal("データエラー", Open(m, other).Last())
-        Assert.Equal(held, Snapshot())
-        Assert.Equal(f, Fm)
-        Assert.Equal({f}, m.ListBox1.Items.Cast(Of String))
+        ' 見出しの違うファイルと、別のプログラムのデータファイル
+        For Each head In {"番号,名前", "プログラム名,Other"}
+            File.WriteAllText(other, head & vbLf & "1,a" & vbLf)
+            Assert.Equal("データエラー", Open(m, other).Last())
+            Assert.Equal(held, Snapshot())
+            Assert.Equal(f, Fm)
+            Assert.Equal({f}, m.ListBox1.Items.Cast(Of String))
+        Next
         m.Close()
     End Sub
 
