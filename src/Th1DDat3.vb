@@ -104,8 +104,8 @@ Public Class Th1DDat3
         End If
 
         '貼り付けデータの取得
-        RowArray = Clipboard.GetText.Replace(vbLf, "").Split(RowStr)
-        ' LF was removed and text split on CR, so "1\r\n2\r\n" gives {"1","2",""}; the empty last
+        RowArray = Clipboard.GetText.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr).Split(RowStr)
+        ' A row ends in CR LF, LF or CR, so "1\r\n2\r\n" and "1\n2\n" give {"1","2",""}; the empty last
         ' piece is dropped, leaving RowNum 2.
         RowNum = RowArray.Length
         If RowArray(RowNum - 1) = "" Then RowNum = RowNum - 1

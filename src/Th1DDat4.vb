@@ -105,7 +105,7 @@ Public Class Th1DDat4
         End If
 
         'クリップボードのデータを取得
-        _str = Clipboard.GetText.Replace(vbLf, "")
+        _str = Clipboard.GetText.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
         'データを配列に格納
 
         temp = _str.Split(_separator)

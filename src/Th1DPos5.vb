@@ -327,9 +327,9 @@ Public Class Th1DPos5
             End If
             j = CType(Val(Dtx.Rows(i - 1).Item(2)), Integer)
             Th1DCom.KPgraph(i, 2) = j
-            ' The last layer has no upper mesh bound, so 999 (boundary surface) passes there. Mesh
-            ' 0 (layer start) passes in any layer.
-            If kp < Th1DCom.NL Then
+            ' A mesh past the layer's meshes is refused in every layer; only in the last layer 999
+            ' (boundary surface) passes. Mesh 0 (layer start) passes in any layer.
+            If kp < Th1DCom.NL Or j <> 999 Then
                 If j > Th1DCom.Mesh(kp) Then
                     MsgBox("No." & LTrim(Str(i)) & "でメッシュ番号が間違っています！", MsgBoxStyle.OkOnly, "入力エラー")
                     Exit Sub

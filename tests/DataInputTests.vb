@@ -24,6 +24,8 @@ Public Class DataInputTests
         Assert.Equal({"55", "66", "20"}, Column(d3.DataGrid1).Take(3))
         d3.Button5.PerformClick()
         Assert.Equal({"20", "20", "20"}, Column(d3.DataGrid1).Take(3))
+        ' Mono のグリッドのコピーと同じく LF だけで終わる行
+        Clipboard.SetText(" 55" & vbLf & " 66" & vbLf)
         d3.Button4.PerformClick()
         d3.Button1.PerformClick()
         Assert.Equal(5, d3.DataGrid1.RowCount)
@@ -36,6 +38,9 @@ Public Class DataInputTests
         d4.Button4.PerformClick()
         d4.TextBox1.Text = "2400"
         d4.Button1.PerformClick()
+        Clipboard.SetText("1100" & vbTab & ".02" & vbTab & "30" & vbLf & "1400" & vbTab & ".05" & vbTab & "900" & vbLf)
+        d4.DataGrid1.CurrentCell = d4.DataGrid1.Item(1, 0)
+        d4.Button4.PerformClick()
         d4.Button1.PerformClick()
         Assert.True(d4.IsDisposed)
         Shown(Of Th1DDat1).Button3.PerformClick()
@@ -43,6 +48,7 @@ Public Class DataInputTests
 
         Assert.Equal({55.0F, 66.0F, 20.0F}, {TempInit(1, 1), TempInit(1, 2), TempInit(1, 3)})
         Assert.Equal({2400.0F, 900.0F, 1.5F, 999.0F}, {Rou(1), Cspec(1, 1), Rlamda(1, 1), TempMat(1, 1)})
+        Assert.Equal({1100.0F, 30.0F, 1400.0F, 900.0F}, {Cspec(2, 1), TempMat(2, 1), Cspec(2, 2), TempMat(2, 2)})
         Assert.Equal(1, KdataChange)
         KdataChange = 0
         m.Close()

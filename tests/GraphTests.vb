@@ -48,7 +48,7 @@ Public Class GraphTests
         Fy = Path.Combine(Dir, "two_res.csv")
         File.Delete(GraphFile())
 
-        For Each points In {({"3,1", "1,1"}), ({"1,6", "1,1"}), ({"1,2", "1,2"})}
+        For Each points In {({"3,1", "1,1"}), ({"1,6", "1,1"}), ({"1,2", "1,2"}), ({"1,1", "2,6"})}
             Assert.Equal({"入力エラー"}, Graph("2", points))
             Assert.False(File.Exists(GraphFile()))
         Next
