@@ -194,6 +194,7 @@ Public Class Th1DCal3
         Dim tima As String
         Dim rsect As Single
         Dim pg As Graphics
+        Dim ft As New Font("ＭＳ ゴシック", 9)
 
         ' Remaining wall time is the remaining share of the run times TimeMax times the wall
         ' seconds per simulated second (b2/b1). For example, 2 of 10 done, TimeMax 100, and 10
@@ -211,7 +212,8 @@ Public Class Th1DCal3
         Call TimConv(tima, rsect)
         tima = "残り " & tima
         pg.Clear(Color.White)
-        pg.DrawString(tima, New Font("ＭＳ ゴシック", 9), Brushes.Black, 1, 1)
+        pg.DrawString(tima, ft, Brushes.Black, 1, 1)
+        ft.Dispose()
         pg.Dispose()
     End Sub
     '-------------------------------
@@ -220,8 +222,8 @@ Public Class Th1DCal3
     Private Sub ResFile1U()
         Dim aa, bb As String
 
-        ' Creates or overwrites Fy. SwK stays open for all later writes and is closed only at the
-        ' end of the Load handler.
+        ' Creates or overwrites Fy. SwK stays open for all later writes and is closed at the end
+        ' of the Load handler, or before Solver1 ends the program on a zero pivot.
         SwK = New StreamWriter(Fy)
 
         bb = "＜＜１次元熱伝導解析の計算結果＞＞"
@@ -1180,6 +1182,7 @@ Public Class Th1DCal3
                 aa = "計算実行エラー"
                 bb = "変数番号" & LTrim(Str(i)) & "で" & "ピボット変数が０になりました。"
                 MsgBox(bb, vbOKOnly, aa)
+                SwK.Close()
                 End
             End If
 
@@ -2027,6 +2030,8 @@ Public Class Th1DCal3
 
         g.Clear(Color.White)
         g.Dispose()
+        f1.Dispose()
+        b1.Dispose()
 
 
         Me.Close()

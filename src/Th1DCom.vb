@@ -37,7 +37,7 @@ Module Th1DCom
     Public Sub DfileInputU(ByVal fxx As String)
         Dim i1, i2 As Integer
         Dim ArrWord() As String
-        Dim sR As New IO.StreamReader(fxx)
+        Using sR As New IO.StreamReader(fxx)
         'プログラム名，タイトル読込
         ArrWord = sR.ReadLine.Split(CChar(","))
         ' A wrong header ends the read before any ReDim, so the data already held stays as it was.
@@ -153,7 +153,7 @@ Module Th1DCom
             Next
         End If
         'リーダのclose
-        sR.Close()
+        End Using
     End Sub
     Public Sub DfileOutU(ByVal fxx As String)
         Dim N1, N2 As Integer
@@ -295,6 +295,7 @@ Module Th1DCom
         If kind > 0 Then
             gr.DrawPolygon(Pens.Black, pPoint) ' 外形を描く
         End If
+        cbrushes.Dispose()
     End Sub
     ''' <summary>
     ''' Kindex carries over between pages, so it must be reset before printing starts. Nline is the
@@ -334,6 +335,7 @@ Module Th1DCom
         Else
             e.HasMorePages = False
         End If
+        Font.Dispose()
     End Sub
     ''' <summary>
     ''' For example kfnum=1 and temp=2.34 give b1=10 and t1=23.4. Rounding up gives 2.4 and cutting
@@ -351,7 +353,7 @@ Module Th1DCom
         If t1 - b1 * t2 = 0 Then
             temp = CInt(t1) / b1
         ElseIf kind > 0 Then
-            temp = Int(t1 + 1) / b1
+            temp = -Int(-t1) / b1
         Else
             temp = Int(t1) / b1
         End If

@@ -74,7 +74,7 @@ Public Class Th1DDat4
         Dim i, l As Integer
 
         RouZ = Rou(k)
-        Rou(k) = TextBox1.Text
+        Rou(k) = Val(TextBox1.Text)
         If RouZ <> Rou(k) Then
             KdataChange = 1
         End If

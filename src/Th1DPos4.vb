@@ -26,6 +26,13 @@ Public Class Th1DPos4
             MsgBox("点の数は1～20です！", MsgBoxStyle.OkOnly, "入力エラー")
             Exit Sub
         End If
+        ' 時間ごとの温度は非定常解析の結果ファイル（4行目の解析種類が0以外）にだけある
+        Dim ca() As String = {}
+        If IO.File.Exists(Th1DCom.Fy) Then ca = IO.File.ReadAllLines(Th1DCom.Fy)
+        If ca.Length < 4 OrElse Val((ca(3) & ",").Split(","c)(1)) = 0 Then
+            MsgBox("非定常解析の計算結果ファイルではありません！", MsgBoxStyle.OkOnly, "入力エラー")
+            Exit Sub
+        End If
 
         ' Th1DPos5 が結果ファイルから読み込む配列（計算を実行していないときは未定義）
         Th1DCom.Nall = 0

@@ -158,6 +158,7 @@ Public Class Th1DPos5
 
         sr1 = New System.IO.StreamReader(Th1DCom.Fy)
         sw1 = New System.IO.StreamWriter(Th1DCom.Fgraph)
+        Try
 
         ca = "＜＜１次元熱伝導解析結果のグラフデータ＞＞"
         sw1.WriteLine(ca)
@@ -178,7 +179,7 @@ Public Class Th1DPos5
         Next
         ca = cav(0)
         For i = 1 To Th1DCom.NPgraph
-            ca = ca & "、" & cav(i)
+            ca = ca & "," & cav(i)
         Next
         sw1.WriteLine(ca)
 
@@ -304,9 +305,11 @@ Public Class Th1DPos5
 
         End If
 
-        sr1.Close()
         sw1.WriteLine("END")
-        sw1.Close()
+        Finally
+            sr1.Close()
+            sw1.Close()
+        End Try
 
     End Sub
 

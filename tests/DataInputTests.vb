@@ -36,6 +36,10 @@ Public Class DataInputTests
         Clipboard.SetText("900" & vbTab & "1.5" & vbTab & "999" & vbCrLf)
         d4.DataGrid1.CurrentCell = d4.DataGrid1.Item(1, 0)
         d4.Button4.PerformClick()
+        ' 空の密度は Val で 0 となる
+        d4.TextBox1.Text = ""
+        d4.Button4.PerformClick()
+        Assert.Equal(0.0F, Rou(1))
         d4.TextBox1.Text = "2400"
         d4.Button1.PerformClick()
         Clipboard.SetText("1100" & vbTab & ".02" & vbTab & "30" & vbLf & "1400" & vbTab & ".05" & vbTab & "900" & vbLf)

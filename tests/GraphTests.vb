@@ -43,9 +43,17 @@ Public Class GraphTests
 
     <Fact>
     Public Sub WrongPointsGiveAnInputErrorAndNoFile()
-        Menu().Close()
-        DfileInputU(DataFile("two.csv", {"1,0.1,5", "1,0.1,5"}, {"1000|1000,10,1000"}, {"0|1,100,0|0,0,0"}, "0"))
-        Fy = Path.Combine(Dir, "two_res.csv")
+        Dim f = DataFile("two.csv", {"1,0.1,5", "1,0.1,5"}, {"1000|1000,10,1000"}, {"0|1,100,0|0,0,0"}, "0")
+        Calc(f, 0)
+        ' 定常解析の結果ファイルと、ない結果ファイル
+        For Each res In {Fy, Path.Combine(Dir, "none_res.csv")}
+            Fy = res
+            File.Delete(GraphFile())
+            Assert.Equal({"入力エラー"}, Graph("2", {"1,1", "2,2"}))
+            Assert.False(File.Exists(GraphFile()))
+            Assert.False(Shown(Of Th1DPos4).IsDisposed)
+        Next
+        Calc(f, 1, tmax:=100, nt:=4, dt0:=5, dtmax:=20)
         File.Delete(GraphFile())
 
         For Each points In {({"3,1", "1,1"}), ({"1,6", "1,1"}), ({"1,2", "1,2"}), ({"1,1", "2,6"})}
