@@ -94,7 +94,7 @@ Public Class Th1DDat3
         Dim ColNum As Integer
         Dim ColNumS As Integer
         Dim RowIndexS As Integer
-        Dim ColumNum As Integer
+        Dim ColIndexF As Integer
         Dim RowIndexF As Integer
         Dim MeshNum As Integer
 
@@ -111,10 +111,10 @@ Public Class Th1DDat3
         If RowArray(RowNum - 1) = "" Then RowNum = RowNum - 1
 
         ' パラメータのセット
-        ColumNum = DataGrid1.CurrentCell.ColumnIndex
+        ColIndexF = DataGrid1.CurrentCell.ColumnIndex
         RowIndexF = DataGrid1.CurrentCell.RowIndex
         Inum = RowIndexF
-        Jnum = ColumNum
+        Jnum = ColIndexF
         ' Records which layer the undo backup belongs to.
         KStageP = KStage
 
@@ -143,7 +143,7 @@ Public Class Th1DDat3
             For J = 0 To ColNumS
                 ' Only the piece landing in column 1 is used; values falling on the mesh-number
                 ' column are ignored.
-                If ColumNum + J = 1 Then
+                If ColIndexF + J = 1 Then
                     TempInit(KStage, RowIndexS) = Val(ColArray(J))
                 End If
             Next J

@@ -90,12 +90,11 @@ Public Class Th1DDat4
     End Sub
 
     Private Sub PasteTreat()
-        Dim J, I, Jmax, Imax, Lmax, Jan, Jan1, Jan2, Jan3 As Integer
-        Dim temp() As String
-        Dim temp1() As String
-        Dim _str As String
-        Dim _separator() As Char = {ControlChars.Cr}
-        Dim _separator1() As Char = {ControlChars.Tab, ","c}
+        Dim J, I, Jmax, Imax, Lmax, RowIndex, RowIndexF, ColIndex, ColIndexF As Integer
+        Dim RowArray() As String
+        Dim ColArray() As String
+        Dim RowStr() As Char = {ControlChars.Cr}
+        Dim ColStr() As Char = {ControlChars.Tab, ","c}
         Dim clip As IDataObject = Clipboard.GetDataObject()
 
         '貼り付けができるかどうかをチェック
@@ -105,22 +104,21 @@ Public Class Th1DDat4
         End If
 
         'クリップボードのデータを取得
-        _str = Clipboard.GetText.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
+        RowArray = Clipboard.GetText.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr).Split(RowStr)
         'データを配列に格納
 
-        temp = _str.Split(_separator)
-        Lmax = temp.Length
+        Lmax = RowArray.Length
         ' Text ending in a line break splits into a final empty element, which is dropped. For
         ' example, "1.2<Tab>3.4<CR><LF>5.6<Tab>7.8<CR><LF>" becomes three parts and Lmax = 2.
-        If temp(Lmax - 1) = "" Then
+        If RowArray(Lmax - 1) = "" Then
             Lmax = Lmax - 1
         End If
 
-        Jan3 = DataGrid1.CurrentCell.ColumnIndex
-        Jan1 = DataGrid1.CurrentCell.RowIndex
+        ColIndexF = DataGrid1.CurrentCell.ColumnIndex
+        RowIndexF = DataGrid1.CurrentCell.RowIndex
 
-        Inum = Jan1
-        Jnum = Jan3
+        Inum = RowIndexF
+        Jnum = ColIndexF
         KStageP = KStage
 
         ' Edits made so far are saved to the arrays first, so the snapshot below and the arrays
@@ -139,16 +137,16 @@ Public Class Th1DDat4
         Next
 
         For I = 0 To Lmax - 1
-            Jan = Jan1 + I
+            RowIndex = RowIndexF + I
             ' Rows past the last segment end the whole paste.
-            If Jan > Imax Then GoTo SkipA
-            temp1 = temp(I).Split(_separator1)
-            For J = 0 To temp1.Length - 1
-                Jan2 = Jan3 + J
+            If RowIndex > Imax Then GoTo SkipA
+            ColArray = RowArray(I).Split(ColStr)
+            For J = 0 To ColArray.Length - 1
+                ColIndex = ColIndexF + J
                 ' Column 0 holds the segment number and is never overwritten. Values beyond column
                 ' 3 are discarded.
-                If (Jan2 <= Jmax And Jan2 > 0) Then
-                    DataGrid1.Item(Jan2, Jan).Value = temp1(J)
+                If (ColIndex <= Jmax And ColIndex > 0) Then
+                    DataGrid1.Item(ColIndex, RowIndex).Value = ColArray(J)
                 End If
             Next
         Next
