@@ -138,7 +138,7 @@ Public Class Th1DPos5
         Dim i As Integer, j As Integer, kc As Integer, l As Integer, m As Integer, n As Integer, s As Integer
         Dim kcl As Integer, ksl As Integer
         Dim ncnt As Integer
-        Dim tim As Single, cyc As Single
+        Dim temp As Single, cyc As Single
         Dim cav(Th1DCom.NPgraph) As String
         Dim kstl(Th1DCom.NL) As Integer '層累積メッシュ番号
         Dim sr1 As System.IO.StreamReader
@@ -210,20 +210,20 @@ Public Class Th1DPos5
                     Select Case m
                         Case Is = 0 '層始点
                             If l = 1 Then '表面なら
-                                tim = Th1DCom.TempSurf(1)
+                                temp = Th1DCom.TempSurf(1)
                             Else
-                                tim = Th1DCom.TempLB(l) '始点の温度
+                                temp = Th1DCom.TempLB(l) '始点の温度
                             End If
                         Case Is = 999 '境界表面
-                            tim = Th1DCom.TempSurf(2)
+                            temp = Th1DCom.TempSurf(2)
                         Case Else
                             If l = 1 Then
-                                tim = Th1DCom.Tu(m)
+                                temp = Th1DCom.Tu(m)
                             Else
-                                tim = Th1DCom.Tu(kstl(l) + m)
+                                temp = Th1DCom.Tu(kstl(l) + m)
                             End If
                     End Select
-                    ca = ca & ",  " & Str(tim)
+                    ca = ca & ",  " & Str(temp)
                 Next
                 ' データの書き込み
                 sw1.WriteLine(ca)
@@ -276,20 +276,20 @@ Public Class Th1DPos5
                             Select Case m
                                 Case Is = 0 '層始点
                                     If l = 1 Then '表面なら
-                                        tim = Th1DCom.TempSurf(1)
+                                        temp = Th1DCom.TempSurf(1)
                                     Else
-                                        tim = Th1DCom.TempLB(l) '始点の温度
+                                        temp = Th1DCom.TempLB(l) '始点の温度
                                     End If
                                 Case Is = 999 '境界表面
-                                    tim = Th1DCom.TempSurf(2)
+                                    temp = Th1DCom.TempSurf(2)
                                 Case Else
                                     If l = 1 Then
-                                        tim = Th1DCom.Tu(m)
+                                        temp = Th1DCom.Tu(m)
                                     Else
-                                        tim = Th1DCom.Tu(kstl(l) + m)
+                                        temp = Th1DCom.Tu(kstl(l) + m)
                                     End If
                             End Select
-                            ca = ca & ",  " & Str(tim)
+                            ca = ca & ",  " & Str(temp)
                         Next
 
                         ' データの書き込み
