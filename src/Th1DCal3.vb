@@ -1661,7 +1661,6 @@ Public Class Th1DCal3
         Dim timeold, timep, timen As Double
         Dim g As Graphics = PictureBox2.CreateGraphics
         Dim f1 As Font = New Font("ＭＳ ゴシック", 9)
-        Dim b1 As Brush = New SolidBrush(Color.Black)
 
         tim = ""
         ' Show and Refresh make the form visible before the calculation holds the UI thread.
@@ -1684,7 +1683,7 @@ Public Class Th1DCal3
         Call TimCal(1, tim)
         aa = aa & tim
         g.Clear(Color.White)
-        g.DrawString(aa, f1, b1, 1, 1)
+        g.DrawString(aa, f1, Brushes.Black, 1, 1)
 
         '初期設定
         Call InitialSet1()
@@ -1788,7 +1787,7 @@ Public Class Th1DCal3
             Call TimCal(1, tim)
             aa = aa & tim
             g.Clear(Color.White)
-            g.DrawString(aa, f1, b1, 1, 1)
+            g.DrawString(aa, f1, Brushes.Black, 1, 1)
 
             istx = 20
 
@@ -2001,7 +2000,7 @@ Public Class Th1DCal3
                 Call TimCal(1, tim)
                 aa = aa & tim
                 g.Clear(Color.White)
-                g.DrawString(aa, f1, b1, 1, 1)
+                g.DrawString(aa, f1, Brushes.Black, 1, 1)
                 Application.DoEvents()
                 If iend = 1 Then Exit Do
             Loop
@@ -2031,7 +2030,6 @@ Public Class Th1DCal3
         g.Clear(Color.White)
         g.Dispose()
         f1.Dispose()
-        b1.Dispose()
 
 
         Me.Close()

@@ -19,7 +19,7 @@ Public Class Th1DPos4
         Dim l As Integer
 
         Th1DCom.Fy = TextBox1.Text
-        Th1DCom.NPgraph = CType(Val(TextBox2.Text), Integer)
+        Th1DCom.NPgraph = Val(TextBox2.Text)
         Th1DCom.Fgraph = TextBox3.Text
         ' KPgraph は20点まで
         If Th1DCom.NPgraph < 1 Or Th1DCom.NPgraph > 20 Then

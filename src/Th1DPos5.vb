@@ -245,7 +245,7 @@ Public Class Th1DPos5
             Th1DCom.Idcycle = CType(ca1(3), Integer)
             ' cyc is the count of written cycles. With Ncycle=10 and Idcycle=3, cycles 0, 3, 6, 9 and 10
             ' are written, so cyc=5 and the last one gives 100.
-            cyc = CType((Th1DCom.Ncycle + Th1DCom.Idcycle - 1) \ Th1DCom.Idcycle + 1, Single)
+            cyc = (Th1DCom.Ncycle + Th1DCom.Idcycle - 1) \ Th1DCom.Idcycle + 1
 
             '読み込みステップの最小値、最大値
             '定常解(非定常計算のｻｲｸﾙNo.0に対応）を要求するかどうかのチェック
@@ -322,13 +322,13 @@ Public Class Th1DPos5
         Dim i As Integer, j As Integer, kp As Integer
 
         For i = 1 To Th1DCom.NPgraph
-            kp = CType(Val(Dtx.Rows(i - 1).Item(1)), Integer)
+            kp = Val(Dtx.Rows(i - 1).Item(1))
             Th1DCom.KPgraph(i, 1) = kp
             If kp < 1 Or kp > Th1DCom.NL Then
                 MsgBox("No." & LTrim(Str(i)) & "で層番号が間違っています！", MsgBoxStyle.OkOnly, "入力エラー")
                 Exit Sub
             End If
-            j = CType(Val(Dtx.Rows(i - 1).Item(2)), Integer)
+            j = Val(Dtx.Rows(i - 1).Item(2))
             Th1DCom.KPgraph(i, 2) = j
             ' A mesh past the layer's meshes is refused in every layer; only in the last layer 999
             ' (boundary surface) passes. Mesh 0 (layer start) passes in any layer.
