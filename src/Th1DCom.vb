@@ -19,7 +19,7 @@ Module Th1DCom
     Public UFileA(6) As String
     Public Xmouse(), Ymouse() As Single
     ''' <summary>
-    ''' ix stays 0 when nothing has changed. Otherwise it is the MsgBox result, and 6 (Yes) means
+    ''' ix stays 0 when nothing has changed. Otherwise it is the MsgBox result, and Yes means
     ''' the changes are discarded and the change flag is cleared.
     ''' </summary>
     Public Sub DataStoreCheck(ByRef ix As Integer)
@@ -27,7 +27,7 @@ Module Th1DCom
         If KdataChange > 0 Then
             Dim xx As String = Fm + "ファイルが変更されていますが、保存なしでよいですか？"
             ix = CInt(MsgBox(xx, MsgBoxStyle.YesNo, "データ変更の警告"))
-            If ix = 6 Then KdataChange = 0
+            If ix = MsgBoxResult.Yes Then KdataChange = 0
         End If
     End Sub
     ''' <summary>

@@ -83,9 +83,9 @@ Public Class Th1DDat3
 
     Private Sub PasteTreat()
         'ペースト処理
-        Dim RowStr As Char() = New Char() {Microsoft.VisualBasic.ChrW(13)}
+        Dim RowStr As Char() = New Char() {ControlChars.Cr}
         ' Cells may be separated by tab (spreadsheet copy) or by comma.
-        Dim ColStr As Char() = New Char() {Microsoft.VisualBasic.ChrW(9), ","}
+        Dim ColStr As Char() = New Char() {ControlChars.Tab, ","}
         Dim RowArray() As String
         Dim ColArray() As String
         Dim I As Integer

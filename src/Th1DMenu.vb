@@ -62,7 +62,7 @@ Public Class Th1DMenu
         Dim ix As Integer
 
         Call DataStoreCheck(ix)
-        If ix = 7 Then
+        If ix = MsgBoxResult.No Then
             e.Cancel = True
             Exit Sub
         End If
@@ -74,7 +74,7 @@ Public Class Th1DMenu
         Dim ix As Integer
 
         Call DataStoreCheck(ix)
-        If ix = 7 Then Exit Sub
+        If ix = MsgBoxResult.No Then Exit Sub
         If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         Call DataOpen(OpenFileDialog1.FileName)
     End Sub
@@ -88,7 +88,7 @@ Public Class Th1DMenu
         fxx = ListBox1.SelectedItem
         ListBox1.ClearSelected()
         Call DataStoreCheck(ix)
-        If ix = 7 Then Exit Sub
+        If ix = MsgBoxResult.No Then Exit Sub
         Call DataOpen(fxx)
     End Sub
 
